@@ -1,0 +1,2 @@
+<%@ Control Inherits="UserControl_Menu" %>
+<div></div>
