@@ -70,7 +70,7 @@ CREATE TABLE documenttype (
   NewDocumentOnlyFromTemplate TINYINT NOT NULL DEFAULT 0,
   CanEditDocDetailOnlyAmount TINYINT NOT NULL DEFAULT 0,
   IsUseCompareForm TINYINT NOT NULL DEFAULT 0,
-  CanReceiveAmountUpToPercent DECIMAL(18,4) NOT NULL DEFAULT 0
+  CanReceiveAmountUpToPercent INT NOT NULL DEFAULT 0
 );
 
 CREATE TABLE documentstatus (

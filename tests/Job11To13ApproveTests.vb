@@ -1,0 +1,84 @@
+' Jobs 11-13 of ReceiveFromPO.aspx: approve, cancel, finish the PO.
+Public Class Job11To13ApproveTests
+
+    Private Shared Function Status(ByVal documentID As Integer) As Integer
+        Return CInt(Db.Scalar("select DocumentStatus from document where DocumentID = @p0", documentID))
+    End Function
+
+    Private Shared Function RefPO(ByVal documentID As Integer) As Integer
+        Return CInt(Db.Scalar("select RefDocumentID from document where DocumentID = @p0", documentID))
+    End Function
+
+    ''' <summary>A new RO of a copy of sample PO 1, saved (a draft) with that date, and opened.</summary>
+    Private Shared Function Draft(ByVal b As Browser, ByVal day As Date) As Integer
+        Dim id As Integer = b.NewRO()
+        b.PostBack("btnSave", New Dictionary(Of String, String) From {{"RdoDocs_DdlDay", day.Day}, {"RdoDocs_DdlMonth", day.Month}, {"RdoDocs_DdlYear", day.Year}})
+        b.Follow()
+        Return id
+    End Function
+
+    Private Shared Function FinishShown(ByVal b As Browser) As Boolean
+        Return Not Regex.IsMatch(b.Html, "<input[^>]*id=""btnFinishDocument""[^>]*display:none")
+    End Function
+
+    <Fact>
+    Public Sub Job11_ApproveMakesTheROApprovedAndThePOReceived_NoLinesOrALaterDateAreRefused()
+        Dim b As Browser = Browser.SignedIn()
+        Dim id As Integer = Draft(b, Date.Today)
+        b.PostBack("btnAppove")
+        Assert.StartsWith("?Action=2&DocumentID=" & id & "&", b.Location.Query)
+        Assert.Equal(2, Status(id))
+        Assert.Equal(b.StaffID, CInt(Db.Scalar("select ApproveStaffID from document where DocumentID = @p0", id)))
+        Assert.Equal(4, Status(RefPO(id)))
+        b.Follow()
+        Assert.Equal("Approved", b.Text("lbDocumentStatus"))
+
+        Dim later As Integer = Draft(b, Date.Today.AddDays(1))
+        b.PostBack("btnAppove")
+        Assert.Contains("alert('The document date cannot be after today.')", b.Html)
+        Assert.Equal(1, Status(later))
+        Assert.Equal(2, Status(RefPO(later)))
+
+        Dim lines() As String = (From m As Match In Regex.Matches(b.Html, "name=""chk"" value=""(\d+)""") Select m.Groups(1).Value).ToArray()
+        Assert.Equal(3, lines.Length)
+        b.PostBack("btnDelete", Nothing, Array.ConvertAll(lines, Function(s) CInt(s)))
+        b.Follow()
+        b.PostBack("btnAppove")
+        Assert.Contains("alert('Please check the material lines before approving')", b.Html)
+        Assert.Equal(1, Status(later))
+    End Sub
+
+    <Fact>
+    Public Sub Job12_CancelMakesTheDraftCancelled_AndGoesToDefault()
+        Dim b As Browser = Browser.SignedIn()
+        Dim id As Integer = Draft(b, Date.Today)
+        b.PostBack("btnCancelDocment")
+        Assert.Equal(302, CInt(b.Status))
+        Assert.Equal("/default.aspx", b.Location.AbsolutePath)
+        Assert.Equal(99, Status(id))
+        Assert.Equal(b.StaffID, CInt(Db.Scalar("select CancelStaffID from document where DocumentID = @p0", id)))
+        Assert.Equal(2, Status(RefPO(id)))
+        b.Open("")
+        Assert.Equal("-", b.Text("lbDocumentStatus"))
+    End Sub
+
+    <Fact>
+    Public Sub Job13_FinishShowsWhileThePOIsPartlyReceived_AndMakesItReceived()
+        Dim b As Browser = Browser.SignedIn()
+        Dim id As Integer = Draft(b, Date.Today)
+        Dim po As Integer = RefPO(id)
+        Assert.False(FinishShown(b))
+        Db.Scalar("update docdetail set Amount = 4 where DocumentID = @p0 and MaterialID = 1", id)
+        b.PostBack("btnAppove")
+        b.Follow()
+        Assert.Equal(3, Status(po))
+        Assert.True(FinishShown(b))
+        b.PostBack("btnFinishDocument")
+        Assert.Equal("/default.aspx", b.Location.AbsolutePath)
+        Assert.Equal(4, Status(po))
+        Assert.Equal(2, Status(id))
+        b.Open("Action=2&DocumentID=" & id & "&DocumentShopID=1")
+        Assert.False(FinishShown(b))
+    End Sub
+
+End Class
