@@ -2,14 +2,6 @@
 ' add, edit and delete lines of a draft receive document.
 Public Class Job05To10LineTests
 
-    ''' <summary>A saved (draft) receive document from a copy of that sample PO, opened at Action=2.</summary>
-    Private Shared Function Draft(ByVal b As Browser, Optional ByVal samplePO As Integer = 1) As Integer
-        Dim id As Integer = b.NewRO(samplePO)
-        b.PostBack("btnSave", New Dictionary(Of String, String) From {{"txtInvoice", "INV-1"}, {"txtNote", "note"}})
-        b.Follow()
-        Return id
-    End Function
-
     Private Shared Function Tag(ByVal b As Browser, ByVal id As String) As String
         Return Regex.Match(b.Html, "<\w+\b[^>]*\bid=""" & id & """[^>]*>").Value
     End Function
@@ -23,7 +15,7 @@ Public Class Job05To10LineTests
     <Fact>
     Public Sub Job05_TypedCodeShowsNameUnitPriceTotal_UnknownCodeShowsNoData()
         Dim b As Browser = Browser.SignedIn()
-        Draft(b)
+        b.NewDraft()
         b.PostBack("txtCode", New Dictionary(Of String, String) From {{"txtCode", "M003"}})
         Assert.Equal("Paper Cup", b.Text("lbMaterialName"))
         Assert.Equal("6", b.Selected("ddlUnit"))
@@ -41,7 +33,7 @@ Public Class Job05To10LineTests
     <Fact>
     Public Sub Job06_PickedMaterialFillsTheEditRowWithWhatThePOHasOpen()
         Dim b As Browser = Browser.SignedIn()
-        Dim doc As Integer = Draft(b)
+        Dim doc As Integer = b.NewDraft()
         b.Open("Action=2&DocumentID=" & doc & "&DocumentShopID=1&selMaterial=1&MaterialCode=M004")
         Assert.Equal("M004", b.Value("txtCode"))
         Assert.Equal("Sugar Syrup", b.Text("lbMaterialName"))
@@ -55,7 +47,7 @@ Public Class Job05To10LineTests
     <Fact>
     Public Sub Job07_ChangedUnitShowsThatUnitsPrice()
         Dim b As Browser = Browser.SignedIn()
-        Draft(b)
+        b.NewDraft()
         b.PostBack("txtCode", New Dictionary(Of String, String) From {{"txtCode", "M003"}})
         b.PostBack("ddlUnit", New Dictionary(Of String, String) From {{"ddlUnit", "5"}})
         Assert.Equal(200, CInt(b.Status))
@@ -66,7 +58,7 @@ Public Class Job05To10LineTests
     <Fact>
     Public Sub Job08_AddedLinesWithAmountAndPercentDiscountAreStoredAndSummed()
         Dim b As Browser = Browser.SignedIn()
-        Dim doc As Integer = Draft(b)
+        Dim doc As Integer = b.NewDraft()
         b.PostBack("txtCode", New Dictionary(Of String, String) From {{"txtCode", "M003"}})
         Dim onclick As String = Web.HttpUtility.HtmlDecode(Regex.Match(Tag(b, "btnSaveMaterial"), "onclick=""([^""]*)""").Groups(1).Value)
         Assert.StartsWith("this.disabled=true;", onclick)
@@ -90,7 +82,7 @@ Public Class Job05To10LineTests
     <Fact>
     Public Sub Job09_EditedLineKeepsItsPercentDiscountAndStoresTheNewAmount()
         Dim b As Browser = Browser.SignedIn()
-        Dim doc As Integer = Draft(b)
+        Dim doc As Integer = b.NewDraft()
         Dim syrup As Integer = Db.Scalar("select DocDetailID from docdetail where DocumentID = @p0 and MaterialID = 4", doc)
         b.Open("Action=3&ModeEdit=1&DocDetailID=" & syrup & "&DocumentID=" & doc & "&DocumentShopID=1")
         Assert.Equal("M004", b.Value("txtCode"))
@@ -106,7 +98,7 @@ Public Class Job05To10LineTests
     <Fact>
     Public Sub Job10_DeleteRemovesBothCheckedLines()
         Dim b As Browser = Browser.SignedIn()
-        Dim doc As Integer = Draft(b)
+        Dim doc As Integer = b.NewDraft()
         Dim ids As MatchCollection = Regex.Matches(b.Html, "name=""chk"" value=""(\d+)""")
         Assert.Equal(3, ids.Count)
         b.PostBack("btnDelete", Nothing, {CInt(ids(0).Groups(1).Value), CInt(ids(2).Groups(1).Value)})

@@ -9,14 +9,6 @@ Public Class Job11To13ApproveTests
         Return CInt(Db.Scalar("select RefDocumentID from document where DocumentID = @p0", documentID))
     End Function
 
-    ''' <summary>A new RO of a copy of sample PO 1, saved (a draft) with that date, and opened.</summary>
-    Private Shared Function Draft(ByVal b As Browser, ByVal day As Date) As Integer
-        Dim id As Integer = b.NewRO()
-        b.PostBack("btnSave", New Dictionary(Of String, String) From {{"RdoDocs_DdlDay", day.Day}, {"RdoDocs_DdlMonth", day.Month}, {"RdoDocs_DdlYear", day.Year}})
-        b.Follow()
-        Return id
-    End Function
-
     Private Shared Function FinishShown(ByVal b As Browser) As Boolean
         Return Not Regex.IsMatch(b.Html, "<input[^>]*id=""btnFinishDocument""[^>]*display:none")
     End Function
@@ -24,7 +16,7 @@ Public Class Job11To13ApproveTests
     <Fact>
     Public Sub Job11_ApproveMakesTheROApprovedAndThePOReceived_NoLinesOrALaterDateAreRefused()
         Dim b As Browser = Browser.SignedIn()
-        Dim id As Integer = Draft(b, Date.Today)
+        Dim id As Integer = b.NewDraft()
         b.PostBack("btnAppove")
         Assert.StartsWith("?Action=2&DocumentID=" & id & "&", b.Location.Query)
         Assert.Equal(2, Status(id))
@@ -33,7 +25,7 @@ Public Class Job11To13ApproveTests
         b.Follow()
         Assert.Equal("Approved", b.Text("lbDocumentStatus"))
 
-        Dim later As Integer = Draft(b, Date.Today.AddDays(1))
+        Dim later As Integer = b.NewDraft(1, Date.Today.AddDays(1))
         b.PostBack("btnAppove")
         Assert.Contains("alert('The document date cannot be after today.')", b.Html)
         Assert.Equal(1, Status(later))
@@ -51,7 +43,7 @@ Public Class Job11To13ApproveTests
     <Fact>
     Public Sub Job12_CancelMakesTheDraftCancelled_AndGoesToDefault()
         Dim b As Browser = Browser.SignedIn()
-        Dim id As Integer = Draft(b, Date.Today)
+        Dim id As Integer = b.NewDraft()
         b.PostBack("btnCancelDocment")
         Assert.Equal(302, CInt(b.Status))
         Assert.Equal("/default.aspx", b.Location.AbsolutePath)
@@ -65,7 +57,7 @@ Public Class Job11To13ApproveTests
     <Fact>
     Public Sub Job13_FinishShowsWhileThePOIsPartlyReceived_AndMakesItReceived()
         Dim b As Browser = Browser.SignedIn()
-        Dim id As Integer = Draft(b, Date.Today)
+        Dim id As Integer = b.NewDraft()
         Dim po As Integer = RefPO(id)
         Assert.False(FinishShown(b))
         Db.Scalar("update docdetail set Amount = 4 where DocumentID = @p0 and MaterialID = 1", id)

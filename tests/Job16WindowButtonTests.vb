@@ -9,9 +9,7 @@ Public Class Job16WindowButtonTests
     <Fact>
     Public Sub Job16_WindowButtonsOpenTheirScreenWithThisDocument_CancelMaterialGoesBackToAction2()
         Dim b As Browser = Browser.SignedIn()
-        Dim id As Integer = b.NewRO()
-        b.PostBack("btnSave")
-        b.Follow()
+        Dim id As Integer = b.NewDraft()
         Dim ids As String = "DocumentID=" & id & "&DocumentShopID=1&" & b.Query.Replace("&InvenID", "&DocumentTypeID=2&InvenID")
 
         b.PostBack("btnCreateDocument")

@@ -4,13 +4,6 @@ Imports POSInventoryPOROModule
 ' change on an approved document.
 Public Class LineRuleTests
 
-    Private Shared Function Draft(ByVal b As Browser) As Integer
-        Dim id As Integer = b.NewRO(1)
-        b.PostBack("btnSave", New Dictionary(Of String, String) From {{"txtInvoice", "INV-2"}})
-        b.Follow()
-        Return id
-    End Function
-
     ''' <summary>The stored lines: Amount|Price|DiscAmount|DiscPercent|Discount|Net|VAT|VATType, one per line.</summary>
     Private Shared Function Lines(ByVal docID As Integer) As String
         Return Db.Scalar("select group_concat(concat_ws('|', Amount, PricePerUnit, DiscountAmount, DiscountPercent, MaterialDiscount, MaterialNetPrice, MaterialVAT, MaterialVATType) " &
@@ -22,7 +15,7 @@ Public Class LineRuleTests
         ' Sample PO 1: M001 excluded VAT, no discount; M002 no VAT, amount discount 30;
         ' M004 included VAT, 10 percent. The new receive document recomputes every line.
         Dim b As Browser = Browser.SignedIn()
-        Dim doc As Integer = Draft(b)
+        Dim doc As Integer = b.NewDraft()
         Assert.Equal("10.0000|250.0000|0.0000|0.0000|0.0000|2500.0000|175.0000|1 / " &
                      "24.0000|45.0000|30.0000|0.0000|30.0000|1050.0000|0.0000|0 / " &
                      "5.0000|180.0000|0.0000|10.0000|90.0000|757.0093|52.9907|2", Lines(doc))
@@ -36,7 +29,7 @@ Public Class LineRuleTests
     <Fact>
     Public Sub ApprovedDocumentRefusesAddingEditingAndDeletingLines()
         Dim b As Browser = Browser.SignedIn()
-        Dim doc As Integer = Draft(b)
+        Dim doc As Integer = b.NewDraft()
         Dim before As String = Lines(doc)
         b.PostBack("txtCode", New Dictionary(Of String, String) From {{"txtCode", "M003"}})
         Db.Scalar("update document set DocumentStatus = 2 where DocumentID = @p0", doc)

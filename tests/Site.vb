@@ -155,4 +155,12 @@ Public Class Browser
         Follow()
         Return CInt(HttpUtility.ParseQueryString(Url.Query)("DocumentID"))
     End Function
+
+    ''' <summary>As NewRO, then saved (a draft, dated day when given) and opened again; gives its id.</summary>
+    Public Function NewDraft(Optional ByVal samplePO As Integer = 1, Optional ByVal day As Date = Nothing) As Integer
+        Dim id As Integer = NewRO(samplePO)
+        PostBack("btnSave", If(day = Nothing, Nothing, New Dictionary(Of String, String) From {{"RdoDocs_DdlDay", day.Day}, {"RdoDocs_DdlMonth", day.Month}, {"RdoDocs_DdlYear", day.Year}}))
+        Follow()
+        Return id
+    End Function
 End Class
