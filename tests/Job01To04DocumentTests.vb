@@ -1,10 +1,6 @@
 ' Jobs 1-4 of ReceiveFromPO.aspx: the working document, a new RO from a PO, opening a document, saving it.
 Public Class Job01To04DocumentTests
 
-    Private Shared Function Status(ByVal documentID As Integer) As Integer
-        Return CInt(Db.Scalar("select DocumentStatus from document where DocumentID = @p0", documentID))
-    End Function
-
     Private Shared Function Fields(ByVal ParamArray pairs() As String) As Dictionary(Of String, String)
         Dim d As New Dictionary(Of String, String)
         For i As Integer = 0 To pairs.Length - 1 Step 2
@@ -18,7 +14,7 @@ Public Class Job01To04DocumentTests
         Dim b As Browser = Browser.SignedIn()
         Dim leftover As Integer = b.NewRO()
         b.Open("")
-        Assert.Equal(99, Status(leftover))
+        Assert.Equal(99, DocumentStatus(leftover))
         Assert.Equal(b.StaffID, CInt(Db.Scalar("select CancelStaffID from document where DocumentID = @p0", leftover)))
         Assert.Equal("-", b.Text("lbDocumentStatus"))
 
@@ -27,7 +23,7 @@ Public Class Job01To04DocumentTests
         b.Open("")
         Assert.Equal("Draft", b.Text("lbDocumentStatus"))
         Assert.Equal(CStr(id), b.Value("hdfDocumentID"))
-        Assert.Equal(1, Status(id))
+        Assert.Equal(1, DocumentStatus(id))
     End Sub
 
     <Fact>
@@ -38,7 +34,7 @@ Public Class Job01To04DocumentTests
         Dim id As Integer = CInt(Db.Scalar("select max(DocumentID) from document where RefDocumentID = @p0", po))
         Assert.Equal(302, CInt(b.Status))
         Assert.StartsWith("?Action=2&DocumentID=" & id & "&DocumentShopID=1&", b.Location.Query)
-        Assert.Equal(0, Status(id))
+        Assert.Equal(0, DocumentStatus(id))
         Assert.Equal(3, CInt(Db.Scalar("select VendorID from document where DocumentID = @p0", id)))
         ' one line per PO line, same material, unit, amount, price and money
         Assert.Equal(2, CInt(Db.Scalar("select count(*) from docdetail r join docdetail p on p.DocDetailID = r.RefDocDetailID " &
@@ -82,7 +78,7 @@ Public Class Job01To04DocumentTests
         b.Open("Action=1&DocumentID=" & id & "&DocumentShopID=1&OldDocumentID=" & leftover & "&OldDocumentShopID=1")
         Assert.Equal(CStr(id), b.Value("hdfDocumentID"))
         Assert.Equal("INV-3", b.Value("txtInvoice"))
-        Assert.Equal(99, Status(leftover))
+        Assert.Equal(99, DocumentStatus(leftover))
 
         b.Open("Action=2&DocumentID=999999&DocumentShopID=1")
         Assert.Contains("alert('Document not found.')", b.Html)
@@ -97,7 +93,7 @@ Public Class Job01To04DocumentTests
         Dim day As Date = Date.Today.AddDays(-2)
         b.PostBack("btnSave", Fields("RdoDocs_DdlDay", day.Day, "RdoDocs_DdlMonth", day.Month, "RdoDocs_DdlYear", day.Year, "txtInvoice", "INV-4", "txtNote", "fourth"))
         Assert.StartsWith("?Action=2&DocumentID=" & id & "&", b.Location.Query)
-        Assert.Equal(1, Status(id))
+        Assert.Equal(1, DocumentStatus(id))
         Assert.Equal(day, CDate(Db.Scalar("select DocumentDate from document where DocumentID = @p0", id)))
         Assert.Equal("INV-4", CStr(Db.Scalar("select DocumentRefNumber from document where DocumentID = @p0", id)))
         Assert.Equal("fourth", CStr(Db.Scalar("select DocumentNote from document where DocumentID = @p0", id)))

@@ -72,11 +72,7 @@ Public Class Job05To10LineTests
 
         Assert.Equal("2.0000|28.0000|10.0000|0.0000|10.0000|46.0000|3.2200|1", Line(doc, 1))
         Assert.Equal("3.0000|45.0000|0.0000|10.0000|13.5000|121.5000|0.0000|0", Line(doc))
-        Assert.Equal("4,671.00", b.Text("lbSubTotal"))
-        Assert.Equal("143.50", b.Text("lbDiscount"))
-        Assert.Equal("4,527.50", b.Text("lbNetPrice"))
-        Assert.Equal("231.21", b.Text("lbTotalVAT"))
-        Assert.Equal("4,705.72", b.Text("lbGrandTotal"))
+        Assert.Equal("4,671.00|143.50|4,527.50|231.21|4,705.72", b.Summary())
     End Sub
 
     <Fact>

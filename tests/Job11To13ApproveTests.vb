@@ -1,10 +1,6 @@
 ' Jobs 11-13 of ReceiveFromPO.aspx: approve, cancel, finish the PO.
 Public Class Job11To13ApproveTests
 
-    Private Shared Function Status(ByVal documentID As Integer) As Integer
-        Return CInt(Db.Scalar("select DocumentStatus from document where DocumentID = @p0", documentID))
-    End Function
-
     Private Shared Function RefPO(ByVal documentID As Integer) As Integer
         Return CInt(Db.Scalar("select RefDocumentID from document where DocumentID = @p0", documentID))
     End Function
@@ -19,17 +15,17 @@ Public Class Job11To13ApproveTests
         Dim id As Integer = b.NewDraft()
         b.PostBack("btnAppove")
         Assert.StartsWith("?Action=2&DocumentID=" & id & "&", b.Location.Query)
-        Assert.Equal(2, Status(id))
+        Assert.Equal(2, DocumentStatus(id))
         Assert.Equal(b.StaffID, CInt(Db.Scalar("select ApproveStaffID from document where DocumentID = @p0", id)))
-        Assert.Equal(4, Status(RefPO(id)))
+        Assert.Equal(4, DocumentStatus(RefPO(id)))
         b.Follow()
         Assert.Equal("Approved", b.Text("lbDocumentStatus"))
 
         Dim later As Integer = b.NewDraft(1, Date.Today.AddDays(1))
         b.PostBack("btnAppove")
         Assert.Contains("alert('The document date cannot be after today.')", b.Html)
-        Assert.Equal(1, Status(later))
-        Assert.Equal(2, Status(RefPO(later)))
+        Assert.Equal(1, DocumentStatus(later))
+        Assert.Equal(2, DocumentStatus(RefPO(later)))
 
         Dim lines() As String = (From m As Match In Regex.Matches(b.Html, "name=""chk"" value=""(\d+)""") Select m.Groups(1).Value).ToArray()
         Assert.Equal(3, lines.Length)
@@ -37,7 +33,7 @@ Public Class Job11To13ApproveTests
         b.Follow()
         b.PostBack("btnAppove")
         Assert.Contains("alert('Please check the material lines before approving')", b.Html)
-        Assert.Equal(1, Status(later))
+        Assert.Equal(1, DocumentStatus(later))
     End Sub
 
     <Fact>
@@ -47,9 +43,9 @@ Public Class Job11To13ApproveTests
         b.PostBack("btnCancelDocment")
         Assert.Equal(302, CInt(b.Status))
         Assert.Equal("/default.aspx", b.Location.AbsolutePath)
-        Assert.Equal(99, Status(id))
+        Assert.Equal(99, DocumentStatus(id))
         Assert.Equal(b.StaffID, CInt(Db.Scalar("select CancelStaffID from document where DocumentID = @p0", id)))
-        Assert.Equal(2, Status(RefPO(id)))
+        Assert.Equal(2, DocumentStatus(RefPO(id)))
         b.Open("")
         Assert.Equal("-", b.Text("lbDocumentStatus"))
     End Sub
@@ -63,12 +59,12 @@ Public Class Job11To13ApproveTests
         Db.Scalar("update docdetail set Amount = 4 where DocumentID = @p0 and MaterialID = 1", id)
         b.PostBack("btnAppove")
         b.Follow()
-        Assert.Equal(3, Status(po))
+        Assert.Equal(3, DocumentStatus(po))
         Assert.True(FinishShown(b))
         b.PostBack("btnFinishDocument")
         Assert.Equal("/default.aspx", b.Location.AbsolutePath)
-        Assert.Equal(4, Status(po))
-        Assert.Equal(2, Status(id))
+        Assert.Equal(4, DocumentStatus(po))
+        Assert.Equal(2, DocumentStatus(id))
         b.Open("Action=2&DocumentID=" & id & "&DocumentShopID=1")
         Assert.False(FinishShown(b))
     End Sub

@@ -19,11 +19,7 @@ Public Class LineRuleTests
         Assert.Equal("10.0000|250.0000|0.0000|0.0000|0.0000|2500.0000|175.0000|1 / " &
                      "24.0000|45.0000|30.0000|0.0000|30.0000|1050.0000|0.0000|0 / " &
                      "5.0000|180.0000|0.0000|10.0000|90.0000|757.0093|52.9907|2", Lines(doc))
-        Assert.Equal("4,480.00", b.Text("lbSubTotal"))
-        Assert.Equal("120.00", b.Text("lbDiscount"))
-        Assert.Equal("4,360.00", b.Text("lbNetPrice"))
-        Assert.Equal("227.99", b.Text("lbTotalVAT"))
-        Assert.Equal("4,535.00", b.Text("lbGrandTotal"))
+        Assert.Equal("4,480.00|120.00|4,360.00|227.99|4,535.00", b.Summary())
     End Sub
 
     <Fact>

@@ -1,10 +1,6 @@
 ' The PO's status over the life of its ROs.
 Public Class PurchaseOrderRuleTests
 
-    Private Shared Function Status(ByVal documentID As Integer) As Integer
-        Return CInt(Db.Scalar("select DocumentStatus from document where DocumentID = @p0", documentID))
-    End Function
-
     <Fact>
     Public Sub APOIsPartlyThenFullyReceivedOverTwoROs_TheSecondGetsTheOpenAmount_CancellingPutsItBack()
         Dim b As Browser = Browser.SignedIn()
@@ -16,8 +12,8 @@ Public Class PurchaseOrderRuleTests
         b.PostBack("btnSaveMaterial", New Dictionary(Of String, String) From {{"txtAmount", "4"}})
         b.Follow()
         b.PostBack("btnAppove")
-        Assert.Equal(2, Status(first))
-        Assert.Equal(3, Status(po))
+        Assert.Equal(2, DocumentStatus(first))
+        Assert.Equal(3, DocumentStatus(po))
 
         ' a second RO of the same PO: only the 6 coffee still open
         b.Open("Action=4&DocumentID=" & po & "&DocumentShopID=1&DocumentStatus=3")
@@ -30,14 +26,14 @@ Public Class PurchaseOrderRuleTests
         b.PostBack("btnSave")
         b.Follow()
         b.PostBack("btnAppove")
-        Assert.Equal(2, Status(second))
-        Assert.Equal(4, Status(po))
+        Assert.Equal(2, DocumentStatus(second))
+        Assert.Equal(4, DocumentStatus(po))
 
         ' cancelling an approved RO: the PO follows what the others received
         b.Open("Action=2&DocumentID=" & second & "&DocumentShopID=1")
         b.PostBack("btnCancelDocment")
-        Assert.Equal(99, Status(second))
-        Assert.Equal(3, Status(po))
+        Assert.Equal(99, DocumentStatus(second))
+        Assert.Equal(3, DocumentStatus(po))
     End Sub
 
 End Class

@@ -29,6 +29,10 @@ Public Module Db
         Return id
     End Function
 
+    Public Function DocumentStatus(ByVal documentID As Integer) As Integer
+        Return CInt(Scalar("select DocumentStatus from document where DocumentID = @p0", documentID))
+    End Function
+
     ''' <summary>A new approved purchase order (status 2, shop 1), a copy of one in stubs/sample.sql.</summary>
     Public Function NewPO(ByVal samplePO As Integer) As Integer
         Scalar("insert into document (ShopID, DocumentTypeID, DocumentNumber, DocumentDate, DocumentStatus, VendorGroupID, VendorID, InsertStaffID, ApproveStaffID) " &
@@ -134,6 +138,11 @@ Public Class Browser
     Public Function Text(ByVal id As String) As String
         Dim m As Match = Regex.Match(Html, "<(\w+)[^>]*\bid=""" & id & """[^>]*>(.*?)</\1>", RegexOptions.Singleline)
         Return If(m.Success, HttpUtility.HtmlDecode(Regex.Replace(m.Groups(2).Value, "<[^>]*>", "")).Trim(), Nothing)
+    End Function
+
+    ''' <summary>The document summary as shown: sub total|discount|net price|total VAT|grand total.</summary>
+    Public Function Summary() As String
+        Return String.Join("|", Text("lbSubTotal"), Text("lbDiscount"), Text("lbNetPrice"), Text("lbTotalVAT"), Text("lbGrandTotal"))
     End Function
 
     ''' <summary>The value of the input with that id.</summary>

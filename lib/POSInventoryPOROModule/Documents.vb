@@ -144,7 +144,7 @@ Namespace POSInventoryPOROModule
             Dim rate As Decimal = VATRate
             For Each row As DataRow In POLines(poID).Rows
                 Dim line As New DocDetail_Data
-                line.Amount = (row("Amount") * row("UnitSmallAmount") - ReceivedSmallAmount(row("DocDetailID"), 0)) / row("UnitSmallAmount")
+                line.Amount = OpenAmount(row)
                 If line.Amount > 0 Then
                     line.MaterialID = row("MaterialID")
                     line.UnitID = row("UnitID")

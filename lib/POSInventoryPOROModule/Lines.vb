@@ -44,7 +44,7 @@ Namespace POSInventoryPOROModule
             Dim material As New ListMaterialDetail_Data With {.MaterialID = table.Rows(0)("MaterialID"), .MaterialName = table.Rows(0)("MaterialName"), .MaterialTaxType = table.Rows(0)("MaterialTaxType"), .AddAmount = 1}
             For Each row As DataRow In POLines(document.RefDocumentID).Rows
                 If row("MaterialID") = material.MaterialID Then
-                    Dim open As Decimal = (row("Amount") * row("UnitSmallAmount") - ReceivedSmallAmount(row("DocDetailID"), 0)) / row("UnitSmallAmount")
+                    Dim open As Decimal = OpenAmount(row)
                     If open > 0 Then material.AddAmount = open
                     Exit For
                 End If

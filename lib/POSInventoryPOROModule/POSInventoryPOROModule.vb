@@ -134,6 +134,11 @@ Namespace POSInventoryPOROModule
             Return table.Rows(0)(0)
         End Function
 
+        ''' <summary>What is still open of a purchase order line (a row of POLines), in the line's unit.</summary>
+        Private Function OpenAmount(ByVal poLine As DataRow) As Decimal
+            Return (poLine("Amount") * poLine("UnitSmallAmount") - ReceivedSmallAmount(poLine("DocDetailID"), 0)) / poLine("UnitSmallAmount")
+        End Function
+
         ''' <summary>The lines of a purchase order, with the small units of their unit.</summary>
         Private Function POLines(ByVal poID As Integer) As DataTable
             Return objDB.List("select d.*, u.UnitSmallAmount from docdetail d join materialunit u on u.UnitID = d.UnitID where d.DocumentID = @p0 order by d.DocDetailID", objCnn, poID)
