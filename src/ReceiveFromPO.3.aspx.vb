@@ -304,7 +304,7 @@ Partial Class Inventory_ReceiveFromPO
                 Me.lh8.Text = ListLangData(7).Lang
             End If
             Me.lblPOOriginalAmount.Text = GetLangText(ListLangData, 8, "Qty(PO)")
-            Me.lblPOAmount.Text = GetLangText(ListLangData, 8, "Qty (RO)") + "#"
+            Me.lblPOAmount.Text = GetLangText(ListLangData, 9, "Qty (RO)") + "#"
             Me.lblPOTotalPrice.Text = GetLangText(ListLangData, 11, "Total (PO)")
 
             '----End Set Language Detail        

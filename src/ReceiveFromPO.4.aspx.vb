@@ -79,6 +79,7 @@ Partial Class Inventory_ReceiveFromPO
                     ElseIf docROData.DocDetailList(i).DiscountPercent > 0 Then
                         MaterialDiscount = docROData.DocDetailList(i).DiscountPercent
                         ddlDiscount.SelectedValue = 2
+                        isDiscount = True
                     End If
                     MaterialNetPrice = docROData.DocDetailList(i).MaterialNetPrice
                     isDocDetailIDreference = -1
@@ -160,7 +161,6 @@ Partial Class Inventory_ReceiveFromPO
                         Else
                             sTmp2.Append("<td style=""text-align:right;"">" & docROData.DocDetailList(i).MaterialNetPrice.ToString(formatObject.CurrencyFormat, InvC) & "</td>")
                         End If
-                        sTmp2.Append("<td style=""text-align:right;"">" & docROData.DocDetailList(i).MaterialNetPrice.ToString(formatObject.CurrencyFormat, InvC) & "</td>")
                         sTmp2.Append("<td>")
                         sTmp2.Append("</td>")
                         sTmp2.Append("</tr>")
@@ -193,7 +193,7 @@ Partial Class Inventory_ReceiveFromPO
                 ddlVAT.SelectedValue = MaterialVATType
                 Select Case actionBy
                     Case FocusControl.Amount, FocusControl.Price, FocusControl.Discount, FocusControl.VAT
-                        PricePerUnit = txtPricePerUnit.Text
+                        If IsNumeric(txtPricePerUnit.Text) Then PricePerUnit = txtPricePerUnit.Text
                         MaterialNetPrice = objInv.CalculateMaterialTotalPrice(MaterialAmount, PricePerUnit, MaterialDiscount, isDiscount, MaterialVATType)
                     Case Else
                         txtPricePerUnit.Text = PricePerUnit

@@ -536,10 +536,9 @@ Partial Class Inventory_ReceiveFromPO
             code = materialCode
         End If
 
-        ' These conversions have no IsNumeric check, so txtAmount and txtDiscount must contain
-        ' numbers or the cast throws.
-        amount = txtAmount.Text
-        discount = txtDiscount.Text
+        ' Text that cannot be read as a number counts as 0.
+        If IsNumeric(txtAmount.Text) Then amount = txtAmount.Text
+        If IsNumeric(txtDiscount.Text) Then discount = txtDiscount.Text
 
         Dim bLoadNewDoc As Boolean = LoadNewDocument(Request.QueryString("DocumentShopID"), Request.QueryString("DocumentID"), Request.QueryString("OldDocumentShopID"), Request.QueryString("OldDocumentID"), resultText)
         If bLoadNewDoc = True Then

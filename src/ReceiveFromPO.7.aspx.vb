@@ -191,7 +191,7 @@ Partial Class Inventory_ReceiveFromPO
             hdfDocumentID.Value = 0
             hdfDocumentShopID.Value = 0
 
-            ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & resultText & "');", True)
+            ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & System.Web.HttpUtility.JavaScriptStringEncode(resultText) & "');", True)
             Return False
         End If
     End Function
@@ -341,6 +341,7 @@ Partial Class Inventory_ReceiveFromPO
             End If
 
         Catch ex As Exception
+            msgResponse.Text = ex.Message
         End Try
     End Sub
 

@@ -46,8 +46,7 @@ Partial Class Inventory_ReceiveFromPO
         Dim PricePerUnit As Decimal = 0
         Dim NetMaterialTotaltPrice As Decimal = 0
         Dim isDiscount As Boolean = False
-        ' Read before the loop, which rewrites ddlDiscount on every pass, so isDiscount holds the
-        ' discount type the dropdown had when this method was entered.
+        ' Read before the loop; a selected line whose discount is a percent sets it again below.
         If ddlDiscount.SelectedValue = EnumDiscountType.Percent Then
             isDiscount = True
         End If
@@ -150,6 +149,7 @@ Partial Class Inventory_ReceiveFromPO
                     ElseIf docROCompareData.MainDocument.DocDetailList(i).DiscountPercent > 0 Then
                         DiscountAmount = docROCompareData.MainDocument.DocDetailList(i).DiscountPercent
                         ddlDiscount.SelectedValue = EnumDiscountType.Percent
+                        isDiscount = True
                     End If
 
                     'Check Vat Typr
@@ -171,10 +171,8 @@ Partial Class Inventory_ReceiveFromPO
                     ' hdfIndexList holds the list position of the selected line, not its
                     ' DocDetailID.
                     hdfIndexList.Value = i
-
-                    ddlDiscount.SelectedValue = EnumDiscountType.Daft
                 Else
-                    ddlDiscount.SelectedValue = EnumDiscountType.Daft
+                    If selectedIndex > -1 Then ddlDiscount.SelectedValue = EnumDiscountType.Daft
                     CStyleColor = ""
                     ' Rows before the selected line go to sbStrMainBuffer (tr1) and rows after it
                     ' go to sbStrCompareBuffer (tr2). The selected line itself gets no table row.
@@ -272,7 +270,6 @@ Partial Class Inventory_ReceiveFromPO
                         sbStrMainBuffer.Append("</td>")
                         sbStrMainBuffer.Append("</tr>")
                     Else
-                        ddlDiscount.SelectedValue = EnumDiscountType.Daft
                         CStyleColor = ""
                         If chkAmountSmall <> docROCompareData.MainDocument.DocDetailList(i).Amount Then
                             CStyleColor = " style=""color:red;"""
@@ -315,7 +312,7 @@ Partial Class Inventory_ReceiveFromPO
                         End Select
 
                         'Request Quantity
-                        sbStrCompareBuffer.Append(" <td style=""text-align:center;"">" & (docROCompareData.CompareWithMaterialList(i).OriginalSmallAmount * docROCompareData.CompareWithMaterialList(i).MainMaterialData.UnitRatio).ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
+                        sbStrCompareBuffer.Append(" <td style=""text-align:center;"">" & chkAmountSmall.ToString(formatObject.MaterialQtyFormat, InvC) & "</td>")
                         'Stock Quantity
                         sbStrCompareBuffer.Append("<td style=""text-align:center;"">" & docROCompareData.MainDocument.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & "<input name=""hdf_m_" & i & """ type=""hidden"" id=""hdf_m_" & i & """ value=""" & docROCompareData.MainDocument.DocDetailList(i).Amount.ToString(formatObject.MaterialQtyFormat, InvC) & """></td>")
 
@@ -393,8 +390,8 @@ Partial Class Inventory_ReceiveFromPO
                 Select Case actionBy
                     Case FocusControl.Amount, FocusControl.Price, FocusControl.Discount, FocusControl.VAT
                         ' When amount, price, discount or VAT triggered the refresh, the typed
-                        ' price is kept. txtPricePerUnit must then hold a number, or CDec throws.
-                        PricePerUnit = CDec(txtPricePerUnit.Text)
+                        ' price is kept; a price that is no number leaves the line's stored price.
+                        If IsNumeric(txtPricePerUnit.Text) Then PricePerUnit = CDec(txtPricePerUnit.Text)
                         NetMaterialTotaltPrice = objInv.CalculateMaterialTotalPrice(mAmount, PricePerUnit, DiscountAmount, isDiscount, mVatType)
                     Case Else
                         ' On any other trigger, the stored line price replaces whatever is in the

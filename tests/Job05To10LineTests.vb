@@ -73,6 +73,13 @@ Public Class Job05To10LineTests
         Assert.Equal("2.0000|28.0000|10.0000|0.0000|10.0000|46.0000|3.2200|1", Line(doc, 1))
         Assert.Equal("3.0000|45.0000|0.0000|10.0000|13.5000|121.5000|0.0000|0", Line(doc))
         Assert.Equal("4,671.00|143.50|4,527.50|231.21|4,705.72", b.Summary())
+
+        ' an amount the database cannot store: the error is shown, nothing is added
+        b.PostBack("txtCode", New Dictionary(Of String, String) From {{"txtCode", "M003"}})
+        b.PostBack("btnSaveMaterial", New Dictionary(Of String, String) From {{"txtAmount", "1000000000000000"}})
+        Assert.Null(b.Location)
+        Assert.NotEqual("", b.Text("msgResponse"))
+        Assert.Equal(5L, Db.Scalar("select count(*) from docdetail where DocumentID = @p0", doc))
     End Sub
 
     <Fact>
@@ -84,11 +91,20 @@ Public Class Job05To10LineTests
         Assert.Equal("M004", b.Value("txtCode"))
         Assert.Equal("5.00", b.Value("txtAmount"))
         Assert.Equal("2", b.Selected("ddlDiscount"))
+        Assert.Equal("810.00", b.Text("lbTotal"))
         b.PostBack("btnSaveMaterial", New Dictionary(Of String, String) From {{"txtAmount", "4"}})
         Assert.Equal(302, CInt(b.Status))
         ' 4 x 180 = 720, 10% = 72, VAT included: 648 x 7 / 107
         Assert.Equal("4.0000|180.0000|0.0000|10.0000|72.0000|605.6075|42.3925|2", Line(doc))
         Assert.Equal(3L, Db.Scalar("select count(*) from docdetail where DocumentID = @p0", doc))
+
+        ' editing the first line: the rows after it have as many cells as the header
+        b.Open("Action=3&ModeEdit=1&DocDetailID=" & Db.Scalar("select min(DocDetailID) from docdetail where DocumentID = @p0", doc) & "&DocumentID=" & doc & "&DocumentShopID=1")
+        Dim rows As MatchCollection = Regex.Matches(b.Html, "<tr class=""row[01]"">(.*?)</tr>", RegexOptions.Singleline)
+        Assert.Equal(2, rows.Count)
+        For Each row As Match In rows
+            Assert.Equal(11, Regex.Matches(row.Groups(1).Value, "<td").Count)
+        Next
     End Sub
 
     <Fact>

@@ -38,4 +38,33 @@ Public Class Job14CompareFormTests
         Assert.Equal(8D, CDec(Db.Scalar("select Amount from docdetail where DocDetailID = @p0", line)))
     End Sub
 
+    <Fact>
+    Public Sub Job14_EditingAPercentLineOfAPartlyReceivedPOKeepsPercentAndShowsOpenAmountsAfterIt()
+        Dim b As Browser = Browser.SignedIn()
+        Dim first As Integer = b.NewDraft()
+        Dim po As Integer = CInt(Db.Scalar("select RefDocumentID from document where DocumentID = @p0", first))
+        Db.Scalar("update docdetail set Amount = Amount - 1 where DocumentID = @p0", first)
+        b.PostBack("btnAppove")
+        b.Open("Action=4&DocumentID=" & po & "&DocumentShopID=1&DocumentStatus=3")
+        b.Follow()
+        Dim id As Integer = CInt(Web.HttpUtility.ParseQueryString(b.Url.Query)("DocumentID"))
+        b.PostBack("btnSave")
+        Dim milk As Integer = CInt(Db.Scalar("select DocDetailID from docdetail where DocumentID = @p0 and MaterialID = 2", id))
+        Dim edit As String = "Action=3&ModeEdit=1&DocDetailID=" & milk & "&DocumentID=" & id & "&DocumentShopID=1"
+        b.Open(edit)
+        b.PostBack("btnSaveMaterial", New Dictionary(Of String, String) From {{"txtDiscount", "10"}, {"ddlDiscount", "2"}})
+        Try
+            Db.Scalar("update documenttype set IsUseCompareForm = 1 where DocumentTypeID = 2")
+            b.Open(edit)
+        Finally
+            Db.Scalar("update documenttype set IsUseCompareForm = 0 where DocumentTypeID = 2")
+        End Try
+
+        ' milk: 1 x 45 less 10 percent
+        Assert.Equal("2", b.Selected("ddlDiscount"))
+        Assert.Equal("40.50", b.Text("lbTotal"))
+        ' syrup after it: 1 of the PO's 5 still open, 1 received
+        Assert.Matches("Sugar Syrup</td> <td[^>]*>1.00</td><td[^>]*>1.00<input", b.Html)
+    End Sub
+
 End Class
