@@ -1,10 +1,6 @@
 ' Jobs 11-13 of ReceiveFromPO.aspx: approve, cancel, finish the PO.
 Public Class Job11To13ApproveTests
 
-    Private Shared Function RefPO(ByVal documentID As Integer) As Integer
-        Return CInt(Db.Scalar("select RefDocumentID from document where DocumentID = @p0", documentID))
-    End Function
-
     Private Shared Function FinishShown(ByVal b As Browser) As Boolean
         Return Not Regex.IsMatch(b.Html, "<input[^>]*id=""btnFinishDocument""[^>]*display:none")
     End Function

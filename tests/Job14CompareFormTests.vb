@@ -42,7 +42,7 @@ Public Class Job14CompareFormTests
     Public Sub Job14_EditingAPercentLineOfAPartlyReceivedPOKeepsPercentAndShowsOpenAmountsAfterIt()
         Dim b As Browser = Browser.SignedIn()
         Dim first As Integer = b.NewDraft()
-        Dim po As Integer = CInt(Db.Scalar("select RefDocumentID from document where DocumentID = @p0", first))
+        Dim po As Integer = RefPO(first)
         Db.Scalar("update docdetail set Amount = Amount - 1 where DocumentID = @p0", first)
         b.PostBack("btnAppove")
         b.Open("Action=4&DocumentID=" & po & "&DocumentShopID=1&DocumentStatus=3")

@@ -33,6 +33,10 @@ Public Module Db
         Return CInt(Scalar("select DocumentStatus from document where DocumentID = @p0", documentID))
     End Function
 
+    Public Function RefPO(ByVal documentID As Integer) As Integer
+        Return CInt(Scalar("select RefDocumentID from document where DocumentID = @p0", documentID))
+    End Function
+
     ''' <summary>A new approved purchase order (status 2, shop 1), a copy of one in stubs/sample.sql.</summary>
     Public Function NewPO(ByVal samplePO As Integer) As Integer
         Scalar("insert into document (ShopID, DocumentTypeID, DocumentNumber, DocumentDate, DocumentStatus, VendorGroupID, VendorID, InsertStaffID, ApproveStaffID) " &
