@@ -15,7 +15,7 @@ Partial Class Inventory_ReceiveFromPO
             tmpDocData = docROData
         End If
 
-        If (objInv.NewRODocumentFromPO(2, refDocumentID, refDocumentShopID, refDocumentStatus, refDocumentShopID, tmpDocData, resultText) = True) Then
+        If (objInv.NewRODocumentFromPO(DocumentTypeID, refDocumentID, refDocumentShopID, refDocumentStatus, refDocumentShopID, tmpDocData, resultText) = True) Then
             hdfDocumentID.Value = tmpDocData.DocumentID
             hdfDocumentShopID.Value = tmpDocData.DocumentShopID
             retObj = True
@@ -140,7 +140,7 @@ Partial Class Inventory_ReceiveFromPO
         Dim isFound As Boolean
 
         If (docTypeProperty.IsUseCompareForm = True) Then
-            If (objInv.CompareDocument_SearchWorkingDocumentForThisStaff(StaffID, 2, isFound, docROCompareData, resultText) = True) Then
+            If (objInv.CompareDocument_SearchWorkingDocumentForThisStaff(StaffID, DocumentTypeID, isFound, docROCompareData, resultText) = True) Then
                 If (docROCompareData.MainDocument.DocumentStatus = 0) Then
                     objInv.CancelDocument(docROCompareData.MainDocument, resultText)
                     docROCompareData = New POSInventoryPOROModule.DocumentWithCompareMaterial_Data
@@ -154,7 +154,7 @@ Partial Class Inventory_ReceiveFromPO
             hdfDocumentID.Value = docROCompareData.MainDocument.DocumentID
             hdfDocumentShopID.Value = docROCompareData.MainDocument.DocumentShopID
         Else
-            If (objInv.SearchWorkingDocumentForThisStaff(StaffID, 2, isFound, docROData, resultText) = True) Then
+            If (objInv.SearchWorkingDocumentForThisStaff(StaffID, DocumentTypeID, isFound, docROData, resultText) = True) Then
                 If (docROData.DocumentStatus = 0) Then
                     objInv.CancelDocument(docROData, resultText)
                     docROData = New POSInventoryPOROModule.Document_Data
@@ -299,7 +299,7 @@ Partial Class Inventory_ReceiveFromPO
             End If
 
 
-            If (ddlDiscount.SelectedValue = 2) Then ' Discount as %
+            If (ddlDiscount.SelectedValue = POSInventoryPOROModule.EnumDiscountType.Percent) Then ' Discount as %
                 If (IsNumeric(txtDiscount.Text) = True) Then
                     isDiscount = CDec(txtDiscount.Text)
                 End If
@@ -309,7 +309,7 @@ Partial Class Inventory_ReceiveFromPO
                 End If
             End If
 
-            If (Request.QueryString("Action") = 2) Then
+            If (Request.QueryString("Action") = POSInventoryPOROModule.EnumReceiveStockDocumentStatus.Add) Then
                 If (AddMaterialInDocDetial(hdfMaterialID.Value, AmountValue, ddlUnit.SelectedValue, PricePerUnitValue, DiscountValue, isDiscount, ddlVAT.SelectedValue, resultText) = True) Then
                     Response.Redirect("ReceiveFromPO.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                 Else
@@ -317,7 +317,7 @@ Partial Class Inventory_ReceiveFromPO
                     ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & resultText & "');", True)
                     Response.Redirect("../default.aspx?a=1&LangID=" & langID & "&StaffID=" & staffID & "&StaffRoleID=" & staffRoleID & "&InvenID=" & Request.QueryString("InvenID"))
                 End If
-            ElseIf (Request.QueryString("Action") = 3) Then
+            ElseIf (Request.QueryString("Action") = POSInventoryPOROModule.EnumReceiveStockDocumentStatus.Edit) Then
 
                 ' Validation for compare amount when using the compare form (received amount must not exceed compare amount plus the allowed %)
                 If (docTypeProperty.IsUseCompareForm = True) Then
@@ -425,14 +425,14 @@ Partial Class Inventory_ReceiveFromPO
         End If
 
         If (DocDetailID.Count > 0) Then
-            If (Request.QueryString("Action") = 2) Then
+            If (Request.QueryString("Action") = POSInventoryPOROModule.EnumReceiveStockDocumentStatus.Add) Then
                 If (DeleteMaterialInDocDetail(DocDetailID, resultText) = True) Then
                     Response.Redirect("ReceiveFromPO.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                 Else
                     msgResponse.Text = resultText
                     CheckForWorkingDocument(staffID, resultText)
                 End If
-            ElseIf (Request.QueryString("Action") = 3) Then
+            ElseIf (Request.QueryString("Action") = POSInventoryPOROModule.EnumReceiveStockDocumentStatus.Edit) Then
                 If (DeleteMaterialInDocDetail(DocDetailID, resultText) = True) Then
                     Response.Redirect("ReceiveFromPO.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                 Else

@@ -126,7 +126,7 @@ Partial Class Inventory_ReceiveFromPO
         Dim ListShops As New List(Of Shop_Data)
         Dim lstInv As New List(Of ListInventory_Data)
         Dim errMsg As String = ""
-        objInv.ListInventoryName(staffRoleID, 2, lstInv, errMsg)
+        objInv.ListInventoryName(staffRoleID, DocumentTypeID, lstInv, errMsg)
         If lstInv.Count > 0 Then
             ddlInv.Items.Clear()
             If ddlInv.Items.Count = 0 Then
@@ -248,8 +248,8 @@ Partial Class Inventory_ReceiveFromPO
         btnSave.Attributes("onclick") = "if (! confirm('" & msgSave & "')) return false;"
         btnDelete.Attributes("onclick") = "if (! confirm('" & msgDelete & "')) return false;"
         btnFinishDocument.Attributes("onclick") = "if (! confirm('" & msgCloseDocument & "')) return false;"
-        ' The finish button is shown only while DocumentRefStatus is 3.
-        If docRO.DocumentRefStatus = 3 Then
+        ' The finish button is shown only while the PO is partly received.
+        If docRO.DocumentRefStatus = EnumDocumentStatus.MultiplePODocumentWaitCompare Then
             btnFinishDocument.Style.Add("display", "")
         Else
             btnFinishDocument.Style.Add("display", "none")
@@ -456,9 +456,9 @@ Partial Class Inventory_ReceiveFromPO
         Dim price As Decimal = 0
         Dim discount As Decimal = 0
         Dim isDiscountPercent As Boolean = False
-        ' A ddlDiscount value of 2 means the discount is a percentage; any other value means an
-        ' amount.
-        If ddlDiscount.SelectedValue = 2 Then
+        ' A ddlDiscount value of Percent means the discount is a percentage; any other value means
+        ' an amount.
+        If ddlDiscount.SelectedValue = EnumDiscountType.Percent Then
             isDiscountPercent = True
         End If
         ' No fields are filled unless the document loads; if it fails, the message is shown and a
@@ -526,7 +526,7 @@ Partial Class Inventory_ReceiveFromPO
         Dim lstMaterial As List(Of ListMaterialDetail_Data)
 
 
-        If ddlDiscount.SelectedValue = 2 Then
+        If ddlDiscount.SelectedValue = EnumDiscountType.Percent Then
             isDiscountPercent = True
         End If
 
@@ -578,7 +578,7 @@ Partial Class Inventory_ReceiveFromPO
                 End If
 
                 ' After each field, focus moves to the next one in entry order; after VAT, it
-                ' moves to save only when Action is 2 or 3.
+                ' moves to save only when Action is Add or Edit.
                 Select Case focusControls
                     Case FocusControl.Amount
                         txtPricePerUnit.Focus()
@@ -590,9 +590,9 @@ Partial Class Inventory_ReceiveFromPO
                         ddlVAT.Focus()
                     Case FocusControl.VAT
                         If Not Request.QueryString("Action") Is Nothing Then
-                            If Request.QueryString("Action") = 2 Then
+                            If Request.QueryString("Action") = EnumReceiveStockDocumentStatus.Add Then
                                 btnSaveMaterial.Focus()
-                            ElseIf Request.QueryString("Action") = 3 Then
+                            ElseIf Request.QueryString("Action") = EnumReceiveStockDocumentStatus.Edit Then
                                 btnSaveMaterial.Focus()
                             End If
                         End If

@@ -161,7 +161,7 @@ Partial Class Inventory_ReceiveFromPO
 #Region "Initial New Document From Document Type Property"
 
     Private Sub InitialDocumentFormFromDocumentTypeProperty()
-        Me.docTypeProperty = Me.objInv.GetDocumentTypePropertyData(2)
+        Me.docTypeProperty = Me.objInv.GetDocumentTypePropertyData(Me.DocumentTypeID)
         If Me.docTypeProperty.NewDocumentOnlyFromTemplate Then
             Me.btnCreateDocument.Style.Add("display", "none")
         End If
@@ -182,11 +182,11 @@ Partial Class Inventory_ReceiveFromPO
             Me.lblPOAmount.Style.Add("display", "none")
             Me.lblTotalPO.Style.Add("display", "none")
 
-            Me.tdDocumentSubTotal.ColSpan = 9
-            Me.tdDocumentDiscount.ColSpan = 9
-            Me.tdDocumentNetPrice.ColSpan = 9
-            Me.tdDocumentTotalVAT.ColSpan = 9
-            Me.tdDocumentGrandTotal.ColSpan = 9
+            Me.tdDocumentSubTotal.ColSpan = COLSPAN_NORMALFORM
+            Me.tdDocumentDiscount.ColSpan = COLSPAN_NORMALFORM
+            Me.tdDocumentNetPrice.ColSpan = COLSPAN_NORMALFORM
+            Me.tdDocumentTotalVAT.ColSpan = COLSPAN_NORMALFORM
+            Me.tdDocumentGrandTotal.ColSpan = COLSPAN_NORMALFORM
             Me.txtCode.Enabled = True
             Me.bts.Visible = True
 

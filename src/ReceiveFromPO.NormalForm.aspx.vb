@@ -33,7 +33,7 @@ Partial Class Inventory_ReceiveFromPO
         Dim i As Integer
         Dim cnt As Integer = 0
 
-        If ddlDiscount.SelectedValue = 2 Then
+        If ddlDiscount.SelectedValue = EnumDiscountType.Percent Then
             isDiscount = True
         End If
 
@@ -64,7 +64,7 @@ Partial Class Inventory_ReceiveFromPO
                 End If
             End If
 
-            ddlDiscount.SelectedValue = 1
+            ddlDiscount.SelectedValue = EnumDiscountType.Daft
             For i = 0 To docROData.DocDetailList.Count - 1
                 If DocDetailID = docROData.DocDetailList(i).DocDetailID Then
                     isMaterialDataExist = True
@@ -75,10 +75,10 @@ Partial Class Inventory_ReceiveFromPO
                     PricePerUnit = docROData.DocDetailList(i).PricePerUnit
                     If docROData.DocDetailList(i).DiscountAmount > 0 Then
                         MaterialDiscount = docROData.DocDetailList(i).DiscountAmount
-                        ddlDiscount.SelectedValue = 1
+                        ddlDiscount.SelectedValue = EnumDiscountType.Daft
                     ElseIf docROData.DocDetailList(i).DiscountPercent > 0 Then
                         MaterialDiscount = docROData.DocDetailList(i).DiscountPercent
-                        ddlDiscount.SelectedValue = 2
+                        ddlDiscount.SelectedValue = EnumDiscountType.Percent
                         isDiscount = True
                     End If
                     MaterialNetPrice = docROData.DocDetailList(i).MaterialNetPrice
@@ -86,7 +86,7 @@ Partial Class Inventory_ReceiveFromPO
                     hdfIndexList.Value = i
                 Else
                     Dim index As Integer = -1
-                    If docROData.DocumentStatus = 1 Then
+                    If docROData.DocumentStatus = EnumDocumentStatus.Draft Then
                         'No  Checkbox  MaterilCode   ItemName    Amount  Unit    PricePerUnit    Discount    VAT %   VAT
                     End If
                     If isDocDetailIDreference > index Then
@@ -100,7 +100,7 @@ Partial Class Inventory_ReceiveFromPO
                         sTmp1.Append("<td style=""text-align:center;"">" & (i + 1) & "</td>")
                         sTmp1.Append("<td style=""text-align:center;""><input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & docROData.DocDetailList(i).DocDetailID & """></td>")
 
-                        If docROData.DocumentStatus = 1 Then
+                        If docROData.DocumentStatus = EnumDocumentStatus.Draft Then
                             sTmp1.Append("<td style=""text-align:left;""><a href=""ReceiveFromPO.aspx?Action=3&ModeEdit=1&DocDetailID=" & docROData.DocDetailList(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & docROData.DocDetailList(i).MaterialCode & "</a></td>")
                         Else
                             sTmp1.Append("<td style=""text-align:left;"">" & docROData.DocDetailList(i).MaterialCode & "</td>")
@@ -111,14 +111,14 @@ Partial Class Inventory_ReceiveFromPO
                         sTmp1.Append("<td style=""text-align:right;"">" & docROData.DocDetailList(i).PricePerUnit.ToString(formatObject.CurrencyFormat, InvC) & "</td>")
                         sTmp1.Append("<td style=""text-align:right;"">" & docROData.DocDetailList(i).MaterialDiscount.ToString(formatObject.CurrencyFormat, InvC) & "</td>")
                         Select Case docROData.DocDetailList(i).MaterialVATType
-                            Case 0
+                            Case EnumVatType.None
                                 sTmp1.Append("<td style=""text-align:center;"">N</td>")
-                            Case 1
+                            Case EnumVatType.Exclude
                                 sTmp1.Append("<td style=""text-align:center;"">E</td>")
-                            Case 2
+                            Case EnumVatType.Include
                                 sTmp1.Append("<td style=""text-align:center;"">V</td>")
                         End Select
-                        If docROData.DocDetailList(i).MaterialVATType = 2 Then
+                        If docROData.DocDetailList(i).MaterialVATType = EnumVatType.Include Then
                             sTmp1.Append("<td style=""text-align:right;"">" & (docROData.DocDetailList(i).MaterialVAT + docROData.DocDetailList(i).MaterialNetPrice).ToString(formatObject.CurrencyFormat, InvC) & "</td>")
                         Else
                             sTmp1.Append("<td style=""text-align:right;"">" & docROData.DocDetailList(i).MaterialNetPrice.ToString(formatObject.CurrencyFormat, InvC) & "</td>")
@@ -138,7 +138,7 @@ Partial Class Inventory_ReceiveFromPO
                         sTmp2.Append("<td style=""text-align:center;"">" & (i + 1) & "</td>")
                         sTmp2.Append("<td style=""text-align:center;""><input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & docROData.DocDetailList(i).DocDetailID & """></td>")
 
-                        If docROData.DocumentStatus = 1 Then
+                        If docROData.DocumentStatus = EnumDocumentStatus.Draft Then
                             sTmp2.Append("<td style=""text-align:left;""><a href=""ReceiveFromPO.aspx?Action=3&ModeEdit=1&DocDetailID=" & docROData.DocDetailList(i).DocDetailID & "&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url & """>" & docROData.DocDetailList(i).MaterialCode & "</a></td>")
                         Else
                             sTmp2.Append("<td style=""text-align:left;"">" & docROData.DocDetailList(i).MaterialCode & "</td>")
@@ -149,14 +149,14 @@ Partial Class Inventory_ReceiveFromPO
                         sTmp2.Append("<td style=""text-align:right;"">" & docROData.DocDetailList(i).PricePerUnit.ToString(formatObject.CurrencyFormat, InvC) & "</td>")
                         sTmp2.Append("<td style=""text-align:right;"">" & docROData.DocDetailList(i).MaterialDiscount.ToString(formatObject.CurrencyFormat, InvC) & "</td>")
                         Select Case docROData.DocDetailList(i).MaterialVATType
-                            Case 0
+                            Case EnumVatType.None
                                 sTmp2.Append("<td style=""text-align:center;"">N</td>")
-                            Case 1
+                            Case EnumVatType.Exclude
                                 sTmp2.Append("<td style=""text-align:center;"">E</td>")
-                            Case 2
+                            Case EnumVatType.Include
                                 sTmp2.Append("<td style=""text-align:center;"">V</td>")
                         End Select
-                        If docROData.DocDetailList(i).MaterialVATType = 2 Then
+                        If docROData.DocDetailList(i).MaterialVATType = EnumVatType.Include Then
                             sTmp2.Append("<td style=""text-align:right;"">" & (docROData.DocDetailList(i).MaterialVAT + docROData.DocDetailList(i).MaterialNetPrice).ToString(formatObject.CurrencyFormat, InvC) & "</td>")
                         Else
                             sTmp2.Append("<td style=""text-align:right;"">" & docROData.DocDetailList(i).MaterialNetPrice.ToString(formatObject.CurrencyFormat, InvC) & "</td>")
@@ -169,7 +169,7 @@ Partial Class Inventory_ReceiveFromPO
             Next
         End If
         'End Of for next loop document detail
-        If docROData.DocumentStatus <> 1 Then
+        If docROData.DocumentStatus <> EnumDocumentStatus.Draft Then
             trEdit.Style.Add("display", "none")
         End If
 
@@ -218,9 +218,9 @@ Partial Class Inventory_ReceiveFromPO
                     ddlVAT.Focus()
                 Case FocusControl.VAT
                     If Not Request.QueryString("Action") Is Nothing Then
-                        If Request.QueryString("Action") = 2 Then
+                        If Request.QueryString("Action") = EnumReceiveStockDocumentStatus.Add Then
                             btnSaveMaterial.Focus()
-                        ElseIf Request.QueryString("Action") = 3 Then
+                        ElseIf Request.QueryString("Action") = EnumReceiveStockDocumentStatus.Edit Then
                             btnSaveMaterial.Focus()
                         End If
                     End If
@@ -273,9 +273,9 @@ Partial Class Inventory_ReceiveFromPO
                         ddlVAT.Focus()
                     Case FocusControl.VAT
                         If Not Request.QueryString("Action") Is Nothing Then
-                            If Request.QueryString("Action") = 2 Then
+                            If Request.QueryString("Action") = EnumReceiveStockDocumentStatus.Add Then
                                 btnSaveMaterial.Focus()
-                            ElseIf Request.QueryString("Action") = 3 Then
+                            ElseIf Request.QueryString("Action") = EnumReceiveStockDocumentStatus.Edit Then
                                 btnSaveMaterial.Focus()
                             End If
                         End If
@@ -343,11 +343,11 @@ Partial Class Inventory_ReceiveFromPO
 
         If Not Request.QueryString("Action") Is Nothing Then
             Select Case Request.QueryString("Action")
-                Case 2
+                Case EnumReceiveStockDocumentStatus.Add
                     btnSaveMaterial.Visible = True
                     btnDelete.Visible = True
                     btnCancelMaterial.Visible = False
-                Case 3
+                Case EnumReceiveStockDocumentStatus.Edit
                     btnSaveMaterial.Visible = True
                     btnDelete.Visible = False
                     btnCancelMaterial.Visible = True
