@@ -287,7 +287,7 @@ Partial Class Inventory_ReceiveFromPO
         Dim AmountValue As Decimal = 0
         Dim PricePerUnitValue As Decimal = 0
         Dim DiscountValue As Decimal = 0
-        Dim isDiscount As Decimal = 0
+        Dim DiscountPercentValue As Decimal = 0
 
         Try
             If (IsNumeric(txtAmount.Text) = True) Then
@@ -301,7 +301,7 @@ Partial Class Inventory_ReceiveFromPO
 
             If (ddlDiscount.SelectedValue = POSInventoryPOROModule.EnumDiscountType.Percent) Then ' Discount as %
                 If (IsNumeric(txtDiscount.Text) = True) Then
-                    isDiscount = CDec(txtDiscount.Text)
+                    DiscountPercentValue = CDec(txtDiscount.Text)
                 End If
             Else  ' Discount as Value
                 If (IsNumeric(txtDiscount.Text) = True) Then
@@ -310,7 +310,7 @@ Partial Class Inventory_ReceiveFromPO
             End If
 
             If (Request.QueryString("Action") = POSInventoryPOROModule.EnumReceiveStockDocumentStatus.Add) Then
-                If (AddMaterialInDocDetial(hdfMaterialID.Value, AmountValue, ddlUnit.SelectedValue, PricePerUnitValue, DiscountValue, isDiscount, ddlVAT.SelectedValue, resultText) = True) Then
+                If (AddMaterialInDocDetial(hdfMaterialID.Value, AmountValue, ddlUnit.SelectedValue, PricePerUnitValue, DiscountValue, DiscountPercentValue, ddlVAT.SelectedValue, resultText) = True) Then
                     Response.Redirect("ReceiveFromPO.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                 Else
 
@@ -322,7 +322,7 @@ Partial Class Inventory_ReceiveFromPO
                 ' Validation for compare amount when using the compare form (received amount must not exceed compare amount plus the allowed %)
                 If (docTypeProperty.IsUseCompareForm = True) Then
                     If (docTypeProperty.CanReceiveAmountUpToPercent > 0) Then ' > 0, Can over receive
-                        Dim compareMaxAmount As Decimal = (CDbl(hdfComparePOAmount.Value) * CDbl(100 + CDec(docTypeProperty.CanReceiveAmountUpToPercent))) / 100
+                        Dim compareMaxAmount As Decimal = (CDbl(hdfComparePOAmount.Value) * CDbl(100 + docTypeProperty.CanReceiveAmountUpToPercent)) / 100
                         If (AmountValue > compareMaxAmount) Then
                             ClientScript.RegisterStartupScript(Me.GetType(), "myalert", "alert('" & msgReceiveUpToAmount & "');", True)
                             txtAmount.Focus()
@@ -332,7 +332,7 @@ Partial Class Inventory_ReceiveFromPO
                 End If
 
 
-                If (UpdateMaterialInDocDetial(hdfIndexList.Value, hdfMaterialID.Value, AmountValue, ddlUnit.SelectedValue, PricePerUnitValue, DiscountValue, isDiscount, ddlVAT.SelectedValue, resultText) = True) Then
+                If (UpdateMaterialInDocDetial(hdfIndexList.Value, hdfMaterialID.Value, AmountValue, ddlUnit.SelectedValue, PricePerUnitValue, DiscountValue, DiscountPercentValue, ddlVAT.SelectedValue, resultText) = True) Then
                     Response.Redirect("ReceiveFromPO.aspx?Action=2&DocumentID=" & hdfDocumentID.Value & "&DocumentShopID=" & hdfDocumentShopID.Value & pms_url)
                 Else
                     msgResponse.Text = resultText
@@ -404,18 +404,18 @@ Partial Class Inventory_ReceiveFromPO
         Dim DocDetailID() As Integer, resultText As String = ""
         chkList = Request.Form("chk")
         Dim CheckBoxIDlist As String = ""
-        Dim Iddlist() As String
+        Dim IDList() As String
         Dim i As Integer
         ReDim DocDetailID(-1)
 
         If chkList <> "" Then
             CheckBoxIDlist = chkList
             If CheckBoxIDlist.IndexOf(",") >= 0 Then
-                Iddlist = CheckBoxIDlist.Split(",")
+                IDList = CheckBoxIDlist.Split(",")
                 ReDim DocDetailID(-1)
-                For i = 0 To Iddlist.Length - 1
+                For i = 0 To IDList.Length - 1
                     ReDim Preserve DocDetailID(DocDetailID.Length)
-                    DocDetailID(DocDetailID.Length - 1) = Iddlist(i)
+                    DocDetailID(DocDetailID.Length - 1) = IDList(i)
                 Next
             Else
                 ReDim DocDetailID(-1)

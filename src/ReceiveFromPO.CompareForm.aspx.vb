@@ -28,14 +28,12 @@ Partial Class Inventory_ReceiveFromPO
         Dim selectedIndex As Integer = 0
         Dim selectedDetailID As Integer = 0
 
-        Dim String_html As String = ""
         Dim strStyleMaterialName As String = ""
-        Dim strMaterialName As String = ""
-        Dim chang_color As Boolean = False
+        Dim strMaterialCode As String = ""
+        Dim isMaterialDataExist As Boolean = False
         Dim strMsg As String = ""
         Dim SmallUnitID As Integer = 0
         Dim mAmount As Decimal = 0
-        Dim SmallUnitName As String = ""
         Dim SmallUnitRatio As Decimal = 0
         Dim mVatType As Integer = 0
         Dim ComparedMaterialTotaltPrice As Decimal = 0
@@ -57,7 +55,6 @@ Partial Class Inventory_ReceiveFromPO
         'Load Main Detail
         Dim sbStrMainBuffer As StringBuilder = New StringBuilder()
         Dim sbStrCompareBuffer As StringBuilder = New StringBuilder()
-        Dim str_font_color As String = ""
 
         ' Delete stays enabled only while the document has lines.
         If docROCompareData.MainDocument.DocDetailList.Count > 0 Then
@@ -124,8 +121,8 @@ Partial Class Inventory_ReceiveFromPO
 
                 If selectedDetailID = docROCompareData.MainDocument.DocDetailList(i).DocDetailID Then
 
-                    chang_color = True
-                    strMaterialName = docROCompareData.MainDocument.DocDetailList(i).MaterialCode
+                    isMaterialDataExist = True
+                    strMaterialCode = docROCompareData.MainDocument.DocDetailList(i).MaterialCode
                     SmallUnitID = docROCompareData.MainDocument.DocDetailList(i).UnitID
                     mVatType = docROCompareData.MainDocument.DocDetailList(i).MaterialVATType
 
@@ -164,7 +161,6 @@ Partial Class Inventory_ReceiveFromPO
                         MaterialTotaltPrice = CDec(docROCompareData.MainDocument.DocDetailList(i).MaterialNetPrice.ToString(formatObject.CurrencyFormat, InvC))
                     End If
 
-                    SmallUnitName = docROCompareData.MainDocument.DocDetailList(i).UnitName
                     ' Setting selectedIndex to -1 routes every later row into the compare buffer,
                     ' and it is never reset inside the loop.
                     selectedIndex = -1
@@ -186,12 +182,12 @@ Partial Class Inventory_ReceiveFromPO
 
                         ' The stripe flag is shared by both buffers and skips the selected line,
                         ' so the stripes continue across the split.
-                        If RowIndex = 0 Then
+                        If rowIndex = 0 Then
                             sbStrMainBuffer.Append("<tr class=""row1""" & strStyleMaterialName & CStyleColor & ">")
-                            RowIndex = 1
+                            rowIndex = 1
                         Else
                             sbStrMainBuffer.Append("<tr class=""row0""" & strStyleMaterialName & CStyleColor & ">")
-                            RowIndex = 0
+                            rowIndex = 0
                         End If
                         'Row index
                         sbStrMainBuffer.Append("<td style=""text-align:center;"">" & i + 1 & "</td>")
@@ -274,12 +270,12 @@ Partial Class Inventory_ReceiveFromPO
                         If chkAmountSmall <> docROCompareData.MainDocument.DocDetailList(i).Amount Then
                             CStyleColor = " style=""color:red;"""
                         End If
-                        If RowIndex = 0 Then
+                        If rowIndex = 0 Then
                             sbStrCompareBuffer.Append("<tr class=""row1""" & strStyleMaterialName & CStyleColor & ">")
-                            RowIndex = 1
+                            rowIndex = 1
                         Else
                             sbStrCompareBuffer.Append("<tr class=""row0""" & strStyleMaterialName & CStyleColor & ">")
-                            RowIndex = 0
+                            rowIndex = 0
                         End If
                         'Row index
                         sbStrCompareBuffer.Append("<td style=""text-align:center;"">" & i + 1 & "</td>")
@@ -363,17 +359,17 @@ Partial Class Inventory_ReceiveFromPO
         ' tr1 and tr2 are assigned even when empty, replacing rows from an earlier render.
         tr1.Text = sbStrMainBuffer.ToString
         tr2.Text = sbStrCompareBuffer.ToString
-        If chang_color = True Then
+        If isMaterialDataExist = True Then
             trEdit.Style.Add("display", "")
 
             Dim mDataList As List(Of ListMaterialDetail_Data)
             ' If the code is not found, the edit row stays visible but its fields are not filled.
-            mDataList = SearchMaterialByCodeAndName(strMaterialName, strMsg)
+            mDataList = SearchMaterialByCodeAndName(strMaterialCode, strMsg)
 
 
             If mDataList.Count > 0 Then
                 btnSaveMaterial.Disabled = False
-                txtCode.Text = strMaterialName
+                txtCode.Text = strMaterialCode
                 txtAmount.Text = mAmount.ToString(formatObject.MaterialQtyFormat, InvC)
                 lbMaterialName.Text = HttpUtility.HtmlEncode(mDataList(0).MaterialName)
                 lbMaterialName.ForeColor = Color.Black

@@ -383,8 +383,6 @@ Partial Class Inventory_ReceiveFromPO
         Dim lstMaterialUnit As New List(Of MaterialUnitForDocDetail_Data)
         Dim errMsg As String = ""
 
-        Dim defaultColorDatagidInCss As String = ""
-
         ddlUnit.Items.Clear()
 
         Dim UnitIDDefault As Integer = 0
@@ -399,13 +397,13 @@ Partial Class Inventory_ReceiveFromPO
         lstMaterialUnit = objInv.GetMaterialUnitNameForAddUpdateDocDetail(docRO, editDocDetailID, materialID, False, ShopID)
 
 
-        Dim ddl As ListItem
+        Dim unitItem As ListItem
         If lstMaterialUnit.Count > 0 Then
             For i As Integer = 0 To lstMaterialUnit.Count - 1
-                ddl = New ListItem
-                ddl.Text = (lstMaterialUnit(i).UnitLargeName)
-                ddl.Value = (lstMaterialUnit(i).UnitLargeID)
-                ddlUnit.Items.Add(ddl)
+                unitItem = New ListItem
+                unitItem.Text = lstMaterialUnit(i).UnitLargeName
+                unitItem.Value = lstMaterialUnit(i).UnitLargeID
+                ddlUnit.Items.Add(unitItem)
 
                 If selUnitID > -1 Then
                     If lstMaterialUnit(i).UnitLargeID = selUnitID Then

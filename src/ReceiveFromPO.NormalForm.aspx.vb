@@ -18,7 +18,6 @@ Partial Class Inventory_ReceiveFromPO
         Dim cls As String = "" 'format style row
         Dim DocDetailID As Integer = 0
         Dim isDocDetailIDreference As Integer = 0
-        Dim groupby As String = ""      'case SRC
         Dim isMaterialDataExist As Boolean = False
         Dim MaterialSearch As String = ""   'Show search material found in list
         Dim MaterialCode As String = ""
@@ -85,11 +84,10 @@ Partial Class Inventory_ReceiveFromPO
                     isDocDetailIDreference = -1
                     hdfIndexList.Value = i
                 Else
-                    Dim index As Integer = -1
                     If docROData.DocumentStatus = EnumDocumentStatus.Draft Then
                         'No  Checkbox  MaterilCode   ItemName    Amount  Unit    PricePerUnit    Discount    VAT %   VAT
                     End If
-                    If isDocDetailIDreference > index Then
+                    If isDocDetailIDreference > -1 Then
                         If cnt = 0 Then
                             sTmp1.Append("<tr class=""row1""" & cls & ">")
                             cnt = 1
@@ -289,8 +287,7 @@ Partial Class Inventory_ReceiveFromPO
 #End Region
 
     Private Sub DisplayDocumentHeaderAndSummary(ByVal dData As Document_Data)
-        Dim i As Integer, k As Integer
-        Dim count As Integer
+        Dim k As Integer
 
 
         If dData.DocumentStatus = -1 Then
