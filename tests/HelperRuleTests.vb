@@ -3,7 +3,7 @@ Imports System.Linq
 Imports ClsWebInventory
 Imports pRoMiSeLanguage.pRoMiSeLanguage
 
-' The rules of issue 3's helpers: language fallback, the year list, staff names.
+' The rules of the helper libraries: language fallback, the year list, staff names.
 Public Class HelperRuleTests
 
     ''' <summary>src/Resources/Language02.xml, found upwards from the test assembly.</summary>

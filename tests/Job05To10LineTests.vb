@@ -1,4 +1,4 @@
-' Jobs 5-10 of JOBS.md through the page: type a code, pick a material, change the unit,
+' Jobs 5-10 of ReceiveFromPO.aspx: type a code, pick a material, change the unit,
 ' add, edit and delete lines of a draft receive document.
 Public Class Job05To10LineTests
 

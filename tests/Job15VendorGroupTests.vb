@@ -1,4 +1,4 @@
-' Job 15 of JOBS.md: changing the vendor group lists that group's vendors.
+' Job 15 of ReceiveFromPO.aspx: changing the vendor group lists that group's vendors.
 Public Class Job15VendorGroupTests
 
     <Fact>

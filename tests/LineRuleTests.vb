@@ -1,6 +1,6 @@
 Imports POSInventoryPOROModule
 
-' The line rules of issue 4: line money for each VAT type and both discount kinds, and no line
+' The line rules: line money for each VAT type and both discount kinds, and no line
 ' change on an approved document.
 Public Class LineRuleTests
 
